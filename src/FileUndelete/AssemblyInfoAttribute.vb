@@ -1,0 +1,13 @@
+Imports NTFSFATReader
+
+Namespace FileUndelete
+Public Class AssemblyInfoAttribute
+    Inherits Attribute
+
+    Public Sub New(ByVal str As String)
+
+    End Sub
+
+End Class
+
+End Namespace
