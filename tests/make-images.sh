@@ -6,9 +6,9 @@ mkdir -p "$out"
 cd "$out"
 rm -f ./*.img
 export MTOOLS_SKIP_CHECK=1 MTOOLS_NO_VFAT=1
-file() { head -c "$2" /dev/urandom > "$1"; }
-file PHOTO.JPG 3000; file SONG.MP3 1536; file NOTES.TXT 700; file DATA.BIN 2048; : > EMPTY.TXT
-file REPORT.DOC 5000; file OLD.ZIP 4096; file KEEP.PNG 100
+fill() { head -c "$2" /dev/urandom > "$1"; }
+fill PHOTO.JPG 3000; fill SONG.MP3 1536; fill NOTES.TXT 700; fill DATA.BIN 2048; : > EMPTY.TXT
+fill REPORT.DOC 5000; fill OLD.ZIP 4096; fill KEEP.PNG 100
 
 # Disk 0: an MBR with a FAT16 partition and an NTFS one; files and a folder deleted on the FAT16.
 truncate -s 24M a-mbr.img

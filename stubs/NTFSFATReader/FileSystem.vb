@@ -70,7 +70,9 @@ Public Class FileSystem
         If scanType = ScanTypes.FormattedDriveScan Then
             FindFolders()
         ElseIf boot.RootCluster = 0 Then
-            ReadFolder(RootEntry, ReadSectors(boot.ReservedSectors + boot.FatCount * boot.FatSectors, boot.FirstDataSector - boot.ReservedSectors - boot.FatCount * boot.FatSectors))
+            ' FAT12 and FAT16 keep the root folder between the FATs and the data clusters.
+            Dim rootStart As Long = boot.ReservedSectors + boot.FatCount * boot.FatSectors
+            ReadFolder(RootEntry, ReadSectors(rootStart, boot.FirstDataSector - rootStart))
         Else
             ReadFolder(RootEntry, ReadChain(boot.RootCluster))
         End If
