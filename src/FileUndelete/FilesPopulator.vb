@@ -85,11 +85,7 @@ Public Class FilesPopulator
                     Dim fileEntry As NTFSFATReader.FileSystem.FileEntry = CType(Entries.Item(i), NTFSFATReader.FileSystem.FileEntry)
 
                     ' Carriage returns in names become spaces so that each name shows on one line.
-                    Dim name_length As Char = Convert.ToChar(13)
-
-                    Dim new_char As Char = Convert.ToChar(32)
-
-                    fileEntry.Name = fileEntry.Name.Replace(name_length, new_char)
+                    fileEntry.Name = fileEntry.Name.Replace(ControlChars.Cr, " "c)
 
                     Dim fileNode As New TreeNode(fileEntry.Name)
 
@@ -168,11 +164,7 @@ Public Class FilesPopulator
 
                     Dim fileEntry As NTFSFATReader.FileSystem.FileEntry = CType(Entries.Item(i), NTFSFATReader.FileSystem.FileEntry)
 
-                    Dim name_length As Char = Convert.ToChar(13)
-
-                    Dim new_char As Char = Convert.ToChar(32)
-
-                    fileEntry.Name = fileEntry.Name.Replace(name_length, new_char)
+                    fileEntry.Name = fileEntry.Name.Replace(ControlChars.Cr, " "c)
 
                     If fileEntry.Extension = "Folder" Then
 
