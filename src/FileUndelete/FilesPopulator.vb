@@ -14,7 +14,7 @@ Public Class FilesPopulator
     Dim UndeletedFilesSize As Long
     Dim UndeletedFilesCount As Integer
     Public Files As ArrayList
-    Dim undelFilesCount As Integer
+    Dim UndeletedFoldersCount As Integer
     Dim folder_stack As Stack
     Dim fileSystem As NTFSFATReader.FileSystem
     Dim filesFoldersGetter As FilesFoldersGetter
@@ -124,7 +124,7 @@ Public Class FilesPopulator
                     ' set, it stays True for the rest of the loop.
                     If fileEntry.Deleted = True OrElse (hasFiles = True And fileEntry.Extension = "Folder") OrElse blnDeleted = True Then
 
-                        undelFilesCount = undelFilesCount + 1
+                        UndeletedFoldersCount = UndeletedFoldersCount + 1
 
                         hasFiles = True
 
@@ -186,7 +186,7 @@ Public Class FilesPopulator
 
                             ' A folder is counted even when it is skipped because it is already on
                             ' the path.
-                            undelFilesCount = undelFilesCount + 1
+                            UndeletedFoldersCount = UndeletedFoldersCount + 1
 
                         End If
 
@@ -249,7 +249,7 @@ Public Class FilesPopulator
 
             fileSystem.FilesCountIdentified = UndeletedFilesCount
 
-            fileSystem.FoldersCountIdentified = undelFilesCount
+            fileSystem.FoldersCountIdentified = UndeletedFoldersCount
 
             fileSystem.DataSizeIdentified = UndeletedFilesSize
 
