@@ -8,10 +8,10 @@ Namespace FileUndelete
 ''' constructed.
 ''' </summary>
 Public Class DrivesLoader
-    Dim SelectedRecoveryFolder As String = ""
+    Dim SelectedDriveLetter As String = ""
     Dim frmMain As frmMain
-    Dim LogicalDeviceName As String = ""
-    Dim LogicalDeviceDescription As String = ""
+    Dim SelectedDiskName As String = ""
+    Dim PhysicalDriveName As String = ""
     Public TotalSpace As Long = 0
 #Region " Constructors "
     Public Sub New(ByVal browser As FileUndelete.frmMain)
@@ -86,8 +86,8 @@ Public Class DrivesLoader
                 DeviceItem = PhysicalDrive.PhysicalDrives.Item(DeviceKey)
 
                 ' Keeps the first device key that is enumerated.
-                If LogicalDeviceName = "" Then
-                    LogicalDeviceName = DeviceKeyName
+                If SelectedDiskName = "" Then
+                    SelectedDiskName = DeviceKeyName
                 End If
                 Try
                     Dim DeviceNode As New TreeNode(PhysicalDrive.GetDiskDisplayString(DeviceItem))
@@ -121,11 +121,11 @@ Public Class DrivesLoader
                                 ' including when it is absent. Only such devices can set the
                                 ' default selection.
                                 If DeviceKeyName.IndexOf("LOGICAL") <> 0 Then
-                                    If SelectedRecoveryFolder = "" Then
-                                        SelectedRecoveryFolder = lg_Drive.DriveLetter.Trim
+                                    If SelectedDriveLetter = "" Then
+                                        SelectedDriveLetter = lg_Drive.DriveLetter.Trim
                                     End If
-                                    If LogicalDeviceDescription = "" Then
-                                        LogicalDeviceDescription = DeviceKeyName
+                                    If PhysicalDriveName = "" Then
+                                        PhysicalDriveName = DeviceKeyName
                                     End If
                                 End If
                                 Dim pli As New PartitionItem(pnode.Text)
