@@ -60,13 +60,13 @@ Friend NotInheritable Class UndeleteFileTypeScan
 
 	''' <summary>All catalogued music/picture/video/document/compressed extensions (excludes any "other" definition).</summary>
 	Public Shared Function BuildKnownNonOtherUnion() As HashSet(Of String)
-		Dim set0 As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-		AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrPictureExtension)
-		AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrAudioExtension)
-		AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrVideoExtension)
-		AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrDocumentExtension)
-		AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrCompressedExtension)
-		Return set0
+		Dim extensions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+		AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrPictureExtension)
+		AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrAudioExtension)
+		AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrVideoExtension)
+		AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrDocumentExtension)
+		AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrCompressedExtension)
+		Return extensions
 	End Function
 
 	''' <summary>Union of extensions for selected checkboxes (excluding Other).</summary>
@@ -76,23 +76,23 @@ Friend NotInheritable Class UndeleteFileTypeScan
 		ByVal includeVideo As Boolean, _
 		ByVal includeDocument As Boolean, _
 		ByVal includeCompressed As Boolean) As HashSet(Of String)
-		Dim set0 As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+		Dim extensions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 		If includePicture Then
-			AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrPictureExtension)
+			AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrPictureExtension)
 		End If
 		If includeAudio Then
-			AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrAudioExtension)
+			AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrAudioExtension)
 		End If
 		If includeVideo Then
-			AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrVideoExtension)
+			AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrVideoExtension)
 		End If
 		If includeDocument Then
-			AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrDocumentExtension)
+			AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrDocumentExtension)
 		End If
 		If includeCompressed Then
-			AddWmpclExtensionArrayToSet(set0, FileDirectoryInfo.arrCompressedExtension)
+			AddWmpclExtensionArrayToSet(extensions, FileDirectoryInfo.arrCompressedExtension)
 		End If
-		Return set0
+		Return extensions
 	End Function
 
 	''' <summary>Predicate snapshot for a scan; include all / none, or selected categories and optional Other.</summary>
