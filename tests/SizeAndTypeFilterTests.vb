@@ -1,6 +1,6 @@
 Imports FileUndelete
 
-Public Class RuleTests
+Public Class SizeAndTypeFilterTests
     <Fact>
     Public Sub GetDriveSizeTakesTheLargestUnitReached()
         Assert.Equal("0 Bytes", DrivesLoader.GetDriveSize(0))

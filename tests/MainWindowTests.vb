@@ -3,9 +3,9 @@ Imports FileUndelete
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Each job run from the main window, on the disk images that make-images.sh made.
+''' Runs what the main window offers on the disk images that make-images.sh made.
 ''' </summary>
-Public Class JobTests
+Public Class MainWindowTests
     Implements IDisposable
 
     ReadOnly window As New frmMain
